@@ -58,6 +58,8 @@ Module Module1
             Exit Sub
         End If
 
+        Application.Run(Form1)
+
     End Sub
 
     Private Sub prAddParam(name As String, value As String)
@@ -795,6 +797,8 @@ Module Module1
         tData.circleId = Integer.Parse(dr("circleId"))
         tData.bookName = dr("bookName").ToString
         tData.price = Integer.Parse(dr("price"))
+        tData.firstEventId = Integer.Parse(dr("firstEventId"))
+        tData.gotEventId = Integer.Parse(dr("gotEventId"))
         tData.firstEventName = dr("firstEventName").ToString
         tData.gotEventName = dr("gotEventName").ToString
         tData.memo = dr("memo").ToString
