@@ -596,7 +596,7 @@ Module Module1
 
         tData.circleId = CircleId
         tData.circleName = dr("circleName").ToString
-        tData.cmsCircleId = dr("cmsCIrcleId").ToString
+        tData.cmsCircleId = dr("cmsCircleId").ToString
         tData.authorName = dr("authorName").ToString
         tData.URL = dr("URL").ToString
         tData.memo = dr("memo").ToString
@@ -679,7 +679,7 @@ Module Module1
 
     End Function
 
-    Public Sub dbGetCircleBooks(CirdleId As String)
+    Public Sub dbGetCircleBooks(CircleId As String)
 
         ' Books are listed by their first event's holdday, newest first, then by name in reverse
         ' order. SQLite treats NULL as smallest, so books without a matching first event come
@@ -687,11 +687,11 @@ Module Module1
         prGetCircleBooks("select books.Id from books " &
             "left join events on books.firstEventId=events.Id " &
             "where books.circleId=@circleId " &
-            "order by events.holdday desc,books.bookName desc ;", CirdleId)
+            "order by events.holdday desc,books.bookName desc ;", CircleId)
 
     End Sub
 
-    Public Sub dbGetCircleBooks(CirdleId As String, eventId As Integer)
+    Public Sub dbGetCircleBooks(CircleId As String, eventId As Integer)
 
 
         ' Only books first released at, or bought at, the given event are listed. eventId is an
@@ -701,7 +701,7 @@ Module Module1
                          "where books.circleId=@circleId " &
                          "and (books.firstEventId=" & eventId.ToString & " " &
                          "or books.gotEventId=" & eventId.ToString & ") " &
-                         "order by events.holdday desc,books.bookName desc ;", CirdleId)
+                         "order by events.holdday desc,books.bookName desc ;", CircleId)
 
     End Sub
 
@@ -990,7 +990,7 @@ Module Module1
 
     End Function
 
-    Public Function dbSetTagData(ttagData As tagData) As Integer
+    Public Function dbSetTagData(tTagData As tagData) As Integer
 
         conn = New SQLiteConnection(commStr)
         conn.Open()
@@ -1000,18 +1000,18 @@ Module Module1
             comm = conn.CreateCommand
             Dim tstr As String = "update tags set"
             tstr &= " tagName=@tagName"
-            tstr &= ",viewNum=" & ttagData.viewNum.ToString
+            tstr &= ",viewNum=" & tTagData.viewNum.ToString
             ' allOnly is written as a literal 0 or 1, which is what dbGetTagData and the
             ' max(tags.allOnly) filter in dbGetCircles expect.
-            If ttagData.allOnly Then
+            If tTagData.allOnly Then
                 tstr &= ",allOnly=1"
             Else
                 tstr &= ",allOnly=0"
             End If
-            tstr &= " where Id=" & ttagData.tagId.ToString & " ;"
+            tstr &= " where Id=" & tTagData.tagId.ToString & " ;"
 
             comm.CommandText = tstr
-            prAddParam("@tagName", ttagData.tagName)
+            prAddParam("@tagName", tTagData.tagName)
             dbSetTagData = comm.ExecuteNonQuery
             trn.Commit()
 
