@@ -3,7 +3,6 @@ Module Module1
 
     Public eId, cId, bId As Integer
     Private chkDB As Integer = 0
-    Private N As Integer = 0
 
     Public dbFn As String
     Private commStr As String
@@ -421,7 +420,6 @@ Module Module1
 
     Public Sub dbGetCircleEvents(CircleId As String)
         Dim i As Integer = 0
-        Dim rtn(10) As String
 
         dbCircleEventId.Clear()
         dbCircleEventName.Clear()
