@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports System.Data.SQLite
-
 Module pub_Fnc
     Public Sub SetTitle(ByVal OBJ As Object, Optional ByVal BetaView As Boolean = False)
         Dim info = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
